@@ -37,6 +37,9 @@ Public Class UpdateVB
                 updatetextfile.Close()
                 If Not str_updatertext = currentversion Then
                     url = updaterexecutableurl
+                    strUsername = fileUsername
+                    strPassword = filePassword
+                    bool_showUI = showUI
                     btn_download.Visible = True
                 End If
             Else
@@ -72,6 +75,8 @@ Public Class UpdateVB
                 updatetextfile.Close()
                 If Not str_updatertext = currentversion Then
                     url = updaterexecutableurl
+                    strUsername = fileUsername
+                    bool_showUI = showUI
                     btn_download.Visible = True
                 End If
             Else

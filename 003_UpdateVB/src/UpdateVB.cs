@@ -98,12 +98,12 @@ namespace UpdateVB
             else
             {
                 var Cli = new WebClient();
-                Cli.DownloadFile(location, My.MyProject.Application.Info.DirectoryPath + "/update.exe");
                 Cli.DownloadProgressChanged += progress_change;
                 Cli.DownloadFileCompleted += delegate (object sender, System.ComponentModel.AsyncCompletedEventArgs e)
                 {
                     this.progress_done();
                 };
+                Cli.DownloadFileAsync(new Uri(location), My.MyProject.Application.Info.DirectoryPath + "/update.exe");
             }
         }
 

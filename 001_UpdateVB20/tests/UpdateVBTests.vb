@@ -1,0 +1,63 @@
+Public Class UpdateVBTests
+    Implements IDisposable
+
+    Private ReadOnly server As New TestServer
+    Private ReadOnly window As New Form
+    Private ReadOnly updater As New UpdateVB_2._0.UpdateVB
+
+    Public Sub New()
+        IO.File.Delete(IO.Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "update.ran"))
+        window.Controls.Add(updater)
+        window.Show()
+    End Sub
+
+    Public Sub Dispose() Implements IDisposable.Dispose
+        window.Dispose()
+        server.Dispose()
+    End Sub
+
+    Private Function Part(name As String) As Control
+        Return updater.Controls(name)
+    End Function
+
+    Private Sub Check(currentVersion As String, Optional update As String = "update.exe")
+        updater.checkforupdate(server.Url & "version.txt", currentVersion, server.Url & update)
+    End Sub
+
+    <Fact>
+    Public Sub LoadHidesButtonAndProgress()
+        Assert.False(Part("btn_download").Visible)
+        Assert.False(Part("progress").Visible)
+    End Sub
+
+    <Fact>
+    Public Sub CheckShowsButtonOnlyForAnotherVersion()
+        Check("2.0")
+        Assert.False(Part("btn_download").Visible)
+        Check("1.0")
+        Assert.True(Part("btn_download").Visible)
+    End Sub
+
+    <Fact>
+    Public Sub CheckReportsUnreachableVersionFile()
+        Dim message = TestServer.MessageOf(Sub() updater.checkforupdate(server.Url & "missing.txt", "1.0", server.Url & "update.exe"))
+        Assert.StartsWith("Error with Updater, ", message)
+        Assert.False(Part("btn_download").Visible)
+    End Sub
+
+    <Fact>
+    Public Sub ClickDownloadsAndRunsUpdate()
+        Check("1.0")
+        Assert.Null(TestServer.MessageOf(Sub() CType(Part("btn_download"), Button).PerformClick()))
+        updater.timer_tick()
+        Assert.Equal(1000, CType(Part("progress"), ProgressBar).Value)
+        Assert.True(TestServer.UpdateRan())
+    End Sub
+
+    <Fact>
+    Public Sub ClickReportsFailedDownload()
+        Check("1.0", "missing.exe")
+        Dim message = TestServer.MessageOf(Sub() CType(Part("btn_download"), Button).PerformClick())
+        Assert.StartsWith("Error with Downloading Update, ", message)
+    End Sub
+End Class
