@@ -33,7 +33,10 @@ Namespace My
                 AddHandler window.Shown, Sub() client.DownloadFileAsync(New Uri(address), destinationFileName)
                 window.ShowDialog()
             End Using
-            If failure IsNot Nothing Then Throw failure
+            If failure IsNot Nothing Then
+                IO.File.Delete(destinationFileName)
+                Throw failure
+            End If
         End Sub
     End Class
 End Namespace

@@ -1,5 +1,33 @@
-' For the Visual Basic parts' tests: a web server on 127.0.0.1 serving version.txt and update.exe
-' (FakeUpdate.exe, which leaves update.ran beside itself), and the text of a message box.
+' For the Visual Basic parts' tests: the control on a shown form, a web server on 127.0.0.1 serving
+' version.txt and update.exe (FakeUpdate.exe, which leaves update.ran beside itself), and the text of a message box.
+Public MustInherit Class ControlTests
+    Implements IDisposable
+
+    Protected ReadOnly server As New TestServer
+    Protected ReadOnly window As New Form
+    Protected ReadOnly updater As New UpdateVB_2._0.UpdateVB
+
+    Protected Sub New()
+        IO.File.Delete(IO.Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "update.ran"))
+        window.Controls.Add(updater)
+        window.Show()
+    End Sub
+
+    Public Sub Dispose() Implements IDisposable.Dispose
+        window.Dispose()
+        server.Dispose()
+    End Sub
+
+    Protected Function Part(name As String) As Control
+        Return updater.Controls(name)
+    End Function
+
+    ' Clicks the download button and returns the text of the message box that the click shows, if any.
+    Protected Function ClickDownload() As String
+        Return TestServer.MessageOf(Sub() CType(Part("btn_download"), Button).PerformClick())
+    End Function
+End Class
+
 Public Class TestServer
     Implements IDisposable
 
@@ -57,7 +85,7 @@ Public Class TestServer
         Return IO.File.Exists(mark)
     End Function
 
-    ' Runs action and returns the text of the message box that it shows, closing the box.
+    ' Runs action and returns the text of the message box that it shows (Mono's MessageBoxForm keeps it in msgbox_text), closing the box.
     Public Shared Function MessageOf(action As Action) As String
         Dim text As String = Nothing
         Dim closer As New Timer With {.Interval = 100}

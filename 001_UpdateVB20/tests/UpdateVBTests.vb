@@ -1,24 +1,5 @@
 Public Class UpdateVBTests
-    Implements IDisposable
-
-    Private ReadOnly server As New TestServer
-    Private ReadOnly window As New Form
-    Private ReadOnly updater As New UpdateVB_2._0.UpdateVB
-
-    Public Sub New()
-        IO.File.Delete(IO.Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "update.ran"))
-        window.Controls.Add(updater)
-        window.Show()
-    End Sub
-
-    Public Sub Dispose() Implements IDisposable.Dispose
-        window.Dispose()
-        server.Dispose()
-    End Sub
-
-    Private Function Part(name As String) As Control
-        Return updater.Controls(name)
-    End Function
+    Inherits ControlTests
 
     Private Sub Check(currentVersion As String, Optional update As String = "update.exe")
         updater.checkforupdate(server.Url & "version.txt", currentVersion, server.Url & update)
@@ -48,7 +29,7 @@ Public Class UpdateVBTests
     <Fact>
     Public Sub ClickDownloadsAndRunsUpdate()
         Check("1.0")
-        Assert.Null(TestServer.MessageOf(Sub() CType(Part("btn_download"), Button).PerformClick()))
+        Assert.Null(ClickDownload())
         updater.timer_tick()
         Assert.Equal(1000, CType(Part("progress"), ProgressBar).Value)
         Assert.True(TestServer.UpdateRan())
@@ -57,7 +38,7 @@ Public Class UpdateVBTests
     <Fact>
     Public Sub ClickReportsFailedDownload()
         Check("1.0", "missing.exe")
-        Dim message = TestServer.MessageOf(Sub() CType(Part("btn_download"), Button).PerformClick())
+        Dim message = ClickDownload()
         Assert.StartsWith("Error with Downloading Update, ", message)
     End Sub
 End Class

@@ -1,24 +1,10 @@
 Public Class UpdateVBTests
-    Implements IDisposable
-
-    Private ReadOnly server As New TestServer With {.User = "user", .Password = "secret"}
-    Private ReadOnly window As New Form
-    Private ReadOnly updater As New UpdateVB_2._0.UpdateVB
+    Inherits ControlTests
 
     Public Sub New()
-        IO.File.Delete(IO.Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "update.ran"))
-        window.Controls.Add(updater)
-        window.Show()
+        server.User = "user"
+        server.Password = "secret"
     End Sub
-
-    Public Sub Dispose() Implements IDisposable.Dispose
-        window.Dispose()
-        server.Dispose()
-    End Sub
-
-    Private Function Part(name As String) As Control
-        Return updater.Controls(name)
-    End Function
 
     Private Sub Check(currentVersion As String, password As String, showUI As Boolean)
         updater.checkforupdate(server.Url & "version.txt", currentVersion, server.Url & "update.exe", "user", password, showUI)
@@ -39,11 +25,14 @@ Public Class UpdateVBTests
     End Sub
 
     <Fact>
-    Public Sub CheckWithoutPasswordShowsButtonOnlyForAnotherVersion()
+    Public Sub FiveArgumentFormChecksAndDownloadsWithUserAlone()
+        server.Password = ""
         updater.checkforupdate(server.Url & "version.txt", "2.0", server.Url & "update.exe", "user", False)
         Assert.False(Part("btn_download").Visible)
         updater.checkforupdate(server.Url & "version.txt", "1.0", server.Url & "update.exe", "user", False)
-        Assert.True(Part("btn_download").Visible)
+        Assert.Null(ClickDownload())
+        updater.timer_tick(updater.timer, EventArgs.Empty)
+        Assert.True(TestServer.UpdateRan())
     End Sub
 
     <Fact>
@@ -56,7 +45,7 @@ Public Class UpdateVBTests
     <Fact>
     Public Sub ClickDownloadsWithCredentialsAndRunsUpdate()
         Check("1.0", "secret", True)
-        Assert.Null(TestServer.MessageOf(Sub() CType(Part("btn_download"), Button).PerformClick()))
+        Assert.Null(ClickDownload())
         updater.timer_tick(updater.timer, EventArgs.Empty)
         Assert.Equal(1000, CType(Part("progress"), ProgressBar).Value)
         Assert.True(TestServer.UpdateRan())
@@ -65,7 +54,7 @@ Public Class UpdateVBTests
     <Fact>
     Public Sub ClickReportsWrongPassword()
         Check("1.0", "wrong", False)
-        Dim message = TestServer.MessageOf(Sub() CType(Part("btn_download"), Button).PerformClick())
+        Dim message = ClickDownload()
         Assert.StartsWith("Error with Downloading Update, ", message)
         Assert.False(IO.File.Exists(IO.Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "update.exe")))
     End Sub
