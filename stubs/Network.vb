@@ -1,6 +1,6 @@
 ' Stand-in for one member of Visual Basic's run-time library: Network.DownloadFile with showUI True,
 ' whose progress dialog throws NullReferenceException under Mono. With showUI True it shows its own
-' progress window while it downloads; with showUI False it hands on to the run-time library.
+' progress window while it downloads (overwriting the file, with no connection timeout); with showUI False it hands on to the run-time library.
 Namespace My
     Partial Friend Class MyComputer
         Private ReadOnly progressNetwork As New ProgressNetwork
