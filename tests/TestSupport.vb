@@ -33,7 +33,6 @@ Public Class TestServer
 
     Private ReadOnly listener As New Net.HttpListener
     Public ReadOnly Url As String
-    Public Version As String = "2.0"
     Public User As String
     Public Password As String
 
@@ -55,7 +54,7 @@ Public Class TestServer
             Dim body As Byte() = Nothing
             Select Case context.Request.Url.AbsolutePath
                 Case "/version.txt"
-                    body = Text.Encoding.UTF8.GetBytes(Version)
+                    body = Text.Encoding.UTF8.GetBytes("2.0")
                 Case "/update.exe"
                     Dim identity = TryCast(context.User?.Identity, Net.HttpListenerBasicIdentity)
                     If User Is Nothing OrElse (identity?.Name = User AndAlso identity.Password = Password) Then
