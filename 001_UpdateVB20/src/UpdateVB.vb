@@ -4,6 +4,7 @@ Public Class UpdateVB
     Public url As String
     Public timer As New Timer
     Public updatetextfileurlstring As String
+    Private ReadOnly tickhandler As EventHandler = AddressOf timer_tick
 
 
     Private Sub UpdateVB_Load(sender As Object, e As EventArgs) Handles Me.Load
@@ -29,7 +30,7 @@ Public Class UpdateVB
                 Dim sr As StreamReader = New StreamReader(My.Application.Info.DirectoryPath & "/version.txtdat")
                 Dim line = sr.ReadToEnd()
                 sr.Close()
-                If line <> currentversion Then ' checks if the version.txtdat version differs from the current version 
+                If line.Trim() <> currentversion Then ' checks if the version.txtdat version differs from the current version 
                     url = updaterexecutableurl
                     btn_download.Visible = True
                     AddHandler btn_download.Click, Sub() btn_click() ' starts the btn_click procedure
@@ -70,7 +71,8 @@ Public Class UpdateVB
                 progress.Maximum = 1000
                 timer.Enabled = True
                 timer.Start()
-                AddHandler timer.Tick, Sub() timer_tick() 'starts timer_tick procedure if update.exe downloads successfully
+                RemoveHandler timer.Tick, tickhandler
+                AddHandler timer.Tick, tickhandler 'starts timer_tick procedure if update.exe downloads successfully
             Else
                 downloadupdate(updaterexecuteableurl)
             End If
@@ -100,6 +102,10 @@ Public Class UpdateVB
                 Shell(My.Application.Info.DirectoryPath & "/update.exe", AppWinStyle.MinimizedFocus)
                 timer.Stop()
                 timer.Enabled = False
+            Else
+                timer.Stop()
+                timer.Enabled = False
+                MsgBox("Error with Updater, " & ex.Message)
             End If
         End Try
     End Sub

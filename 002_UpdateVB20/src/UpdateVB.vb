@@ -35,7 +35,7 @@ Public Class UpdateVB
                 Dim updatetextfile As New StreamReader(My.Application.Info.DirectoryPath & "/version.txtdat")
                 Dim str_updatertext As String = updatetextfile.ReadToEnd
                 updatetextfile.Close()
-                If Not str_updatertext = currentversion Then
+                If Not str_updatertext.Trim() = currentversion Then
                     url = updaterexecutableurl
                     strUsername = fileUsername
                     strPassword = filePassword
@@ -73,7 +73,7 @@ Public Class UpdateVB
                 Dim updatetextfile As New StreamReader(My.Application.Info.DirectoryPath & "/version.txtdat")
                 Dim str_updatertext As String = updatetextfile.ReadToEnd
                 updatetextfile.Close()
-                If Not str_updatertext = currentversion Then
+                If Not str_updatertext.Trim() = currentversion Then
                     url = updaterexecutableurl
                     strUsername = fileUsername
                     bool_showUI = showUI
@@ -122,6 +122,7 @@ Public Class UpdateVB
                 progress.Maximum = 1000
                 timer.Enabled = True
                 timer.Start()
+                RemoveHandler timer.Tick, AddressOf timer_tick
                 AddHandler timer.Tick, AddressOf timer_tick
             Else
                 downloadupdate(updaterexecuteableurl, username, password, showUI)
@@ -153,6 +154,10 @@ Public Class UpdateVB
                 Shell(My.Application.Info.DirectoryPath & "/update.exe")
                 timer.Stop()
                 timer.Enabled = False
+            Else
+                timer.Stop()
+                timer.Enabled = False
+                MsgBox("Error with Updater, " & ex.Message)
             End If
         End Try
     End Sub

@@ -56,7 +56,7 @@ namespace UpdateVB
                     {
                         text = r.ReadToEnd();
                     }
-                    if (Operators.CompareString(version, text, false) == 0)
+                    if (Operators.CompareString(version, text.Trim(), false) == 0)
                         this.updateavailable = false;
                     else
                         this.updateavailable = true;
@@ -101,6 +101,8 @@ namespace UpdateVB
                 Cli.DownloadProgressChanged += progress_change;
                 Cli.DownloadFileCompleted += delegate (object sender, System.ComponentModel.AsyncCompletedEventArgs e)
                 {
+                    if (e.Error != null)
+                        File.Delete(My.MyProject.Application.Info.DirectoryPath + "/update.exe");
                     this.progress_done();
                 };
                 Cli.DownloadFileAsync(new Uri(location), My.MyProject.Application.Info.DirectoryPath + "/update.exe");

@@ -90,8 +90,11 @@ public class UpdateVBTests : IDisposable
     }
 
     [Fact]
-    public void RunUpdateWithoutFileReportsIt()
+    public void FailedDownloadIsNoSuccessAndRunUpdateReportsIt()
     {
+        updater.downloadupdate(url + "missing.exe");
+        Thread.Sleep(7000);
+        Assert.False(updater.downloadsuccess);
         string text = null;
         var closer = new System.Windows.Forms.Timer { Interval = 100 };
         closer.Tick += (sender, e) =>
