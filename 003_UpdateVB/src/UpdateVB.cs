@@ -69,7 +69,6 @@ namespace UpdateVB
             catch (Exception ex)
             {
                 ProjectData.SetProjectError(ex);
-                Exception ex2 = ex;
                 ProjectData.ClearProjectError();
             }
         }
@@ -118,9 +117,9 @@ namespace UpdateVB
         [MethodImpl(MethodImplOptions.NoOptimization | MethodImplOptions.NoInlining)]
         public void progress_done()
         {
-            var fileinfo_ = My.MyProject.Computer.FileSystem.GetFileInfo(My.MyProject.Application.Info.DirectoryPath + "/update.exe");
+            var fileinfo = My.MyProject.Computer.FileSystem.GetFileInfo(My.MyProject.Application.Info.DirectoryPath + "/update.exe");
             Thread.Sleep(5000);
-            if (fileinfo_.Exists)
+            if (fileinfo.Exists)
             {
                 this.downloadsuccess = true;
             }
